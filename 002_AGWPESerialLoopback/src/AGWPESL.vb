@@ -1,0 +1,749 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.IO
+Imports System.IO.IsolatedStorage
+
+Public Class AGWPESL
+    Inherits System.Windows.Forms.Form
+    ''' <summary>
+    ''' The 36-byte header buffer (indices 0 to 35), reused for every command sent to the engine.
+    ''' </summary>
+    Dim ByteReg(35) As Byte
+    ''' <summary>
+    ''' One socket serves the whole form lifetime and is closed only when the form closes.
+    ''' </summary>
+    Dim s As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+    Dim RecvBytes(35) As Byte
+    Dim strRetPage As String = Nothing
+    Dim LengthOfData As Integer
+    Dim DataString As String
+    Dim ASCII As System.Text.Encoding = System.Text.Encoding.ASCII
+    Dim TT1 As Integer
+    Dim TT2 As Integer
+    Dim TT21 As Integer
+    Dim TT22 As Integer
+    Dim TT23 As Integer
+    Dim InputStr As String
+    Dim ToSendStr As String
+
+    ''' <summary>
+    ''' Five elements; only indices 0 to 3 are read, one per serial control.
+    ''' </summary>
+    Dim DesiredPort(4) As Integer
+    Dim PreviousChar As Byte
+    ''' <summary>
+    ''' Number used for the label of the next port added to SetupPorts.
+    ''' </summary>
+    Dim ITY
+    Dim I
+    Dim frmSplash As Splash = New Splash
+    Dim ControlCode As Integer
+    Dim Bytes As Integer
+
+#Region " Windows Form Designer generated code "
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add any initialization after the InitializeComponent() call
+        AddHandler MyBase.Load, AddressOf Form1_Load
+        AddHandler Button1.Click, AddressOf Button1_Click
+    End Sub
+
+    <STAThread()> Public Shared Sub Main()
+        Application.Run(New AGWPESL)
+    End Sub
+
+#End Region
+
+    Function SaveSettings()
+        On Error Resume Next
+        Dim Idx
+        Dim EKORD
+        Dim TT
+        EKORD = ""
+        For Idx = 0 To SetupPorts.Items.Count - 1
+            ' Selecting each item in turn leaves the last item selected.
+            SetupPorts.SelectedIndex = Idx
+            Dim CJJ
+            CJJ = SetupPorts.SelectedItem
+            TT = InStr(1, CJJ, ":::", CompareMethod.Text) + 3
+            ' Each entry adds ":::" and the item text after ":::", with its trailing backtick
+            ' replaced. Example: "Port 0:::1`0`5`" adds ":::1`0`5`".
+            EKORD = EKORD & ":::" & Mid(CJJ, TT, Len(CJJ) - TT) & "`"
+        Next
+        Dim ifs As IsolatedStorageFile = IsolatedStorageFile.GetStore(IsolatedStorageScope.User Or _
+        IsolatedStorageScope.Domain Or IsolatedStorageScope.Assembly, Nothing, Nothing)
+
+        ' CreateNew fails if the file exists, so it is deleted first. On Error Resume Next lets
+        ' the missing-file error on a first save pass.
+        ifs.DeleteFile("AGWPELIsettings.ini")
+
+        Dim isfs As IsolatedStorageFileStream = New IsolatedStorageFileStream("AGWPELIsettings.ini", _
+        FileMode.CreateNew, ifs)
+
+        Dim Idk As StreamWriter = New StreamWriter(isfs)
+
+        ' One comma-separated line. No field may contain a comma or ReadSettings will split it
+        ' wrongly.
+        Idk.WriteLine(CommPortTU.Text & "," & PORTRATE.SelectedIndex & "," & AGWPETU.Text & "," & TCPIPPort.Text & "," & AutoS.Checked & "," & MachineName.Text & "," & EKORD)
+        Idk.Close()
+    End Function
+
+
+    Function ReadSettings()
+        On Error Resume Next
+
+        Dim ifs As IsolatedStorageFile = IsolatedStorageFile.GetStore(IsolatedStorageScope.User Or _
+        IsolatedStorageScope.Domain Or IsolatedStorageScope.Assembly, Nothing, Nothing)
+
+        Dim isfs As IsolatedStorageFileStream = New IsolatedStorageFileStream("AGWPELIsettings.ini", _
+        FileMode.Open, ifs)
+
+        Dim E
+        Dim J
+        Dim F
+        Dim CommPort
+        Dim MR
+        Dim PortAuto
+
+
+        Dim I2 As StreamReader = New StreamReader(isfs)
+        Dim I3 = I2.ReadLine
+        I2.Close()
+
+
+        ' The first three fields are stepped over; only the TCP port, autostart flag and host name
+        ' are restored here.
+        J = 1
+        F = InStr(I3, ",", CompareMethod.Text)
+        J = InStr(F + 1, I3, ",", CompareMethod.Text) - 1
+        F = InStr(J + 2, I3, ",", CompareMethod.Text) - 1
+        J = InStr(F + 2, I3, ",", CompareMethod.Text) - 1
+        TCPIPPort.Text = Mid(I3, F + 2, J - F - 1)
+        F = InStr(J + 2, I3, ",", CompareMethod.Text) - 1
+        AutoS.Checked = Mid(I3, J + 2, F - J - 1)
+        J = InStr(F + 2, I3, ",", CompareMethod.Text) - 1
+        MachineName.Text = Mid(I3, F + 2, J - F - 1)
+        E = 1
+        ITY = 0
+        ' InStr returns 0 when no ":::" is left, so E becomes -1 and parsing stops. Items are
+        ' appended to whatever the list already holds.
+        Do While E <> -1
+            J = InStr(F + 2, I3, ":::", CompareMethod.Text) - 1
+            E = J
+            J = J + 2
+            If E = -1 Then Return Nothing
+            F = InStr(J + 2, I3, "`", CompareMethod.Text) - 1
+            CommPort = Mid(I3, J + 2, F - J - 1)
+            J = InStr(F + 2, I3, "`", CompareMethod.Text) - 1
+            MR = Mid(I3, F + 2, J - F - 1)
+            F = InStr(J + 2, I3, "`", CompareMethod.Text) - 1
+            PortAuto = Mid(I3, J + 2, F - J - 1)
+            ' Labels are renumbered from 0 whatever numbers were saved.
+            SetupPorts.Items.Add("Port " & ITY & ":::" & CommPort & "`" & MR & "`" & PortAuto & "`")
+            ITY = ITY + 1
+        Loop
+        Return Nothing
+    End Function
+
+    Function ListenForData() As String
+        On Error GoTo Err
+        ControlCode = 0
+        Dim CommPort As Integer
+        strRetPage = ""
+        LengthOfData = 0
+        ' A 1 microsecond poll keeps the timer tick from blocking when nothing is pending.
+        If s.[Poll](1, SelectMode.SelectRead) Then
+            TT1 = TT1 + 1
+            ' Receive can return fewer than 36 bytes. Bytes records how many arrived, and the rest
+            ' of RecvBytes keeps the previous header.
+            Bytes = s.Receive(RecvBytes)
+            strRetPage = "AGWPE's response is:" & vbCrLf
+            I = 0
+            For I = 0 To RecvBytes.Length - 1
+                strRetPage += " " & Hex(RecvBytes(I))
+            Next
+            strRetPage += ":::" & Bytes & vbCrLf & vbCrLf
+
+            ' Only the low byte of the length field is read, so the data length is taken as 0 to
+            ' 255.
+            LengthOfData = RecvBytes(28)
+            strRetPage += ".:." & LengthOfData
+            ControlCode = RecvBytes(4)
+            If LengthOfData <> 0 Then
+                ' b has LengthOfData + 1 slots; the extra last slot holds the closing C0 marker.
+                Dim b(LengthOfData) As Byte
+                ' Receive may return fewer than LengthOfData bytes; the unfilled slots keep zero.
+                s.Receive(b, LengthOfData, 0)
+                If ControlCode = &H4B Then
+                    strRetPage += "KISS HEX VALUES: " + vbCrLf
+                    ' C0 opens the KISS frame and 00 is the KISS command byte for a data frame.
+                    ToSendStr = Chr(&HC0) + Chr(0)
+                    b(0) = &HC0
+                    b(LengthOfData) = &HC0
+                    ' Skips b(0) and b(LengthOfData), which only hold the C0 markers, so the first
+                    ' received data byte is not forwarded. Escapes follow KISS: DB becomes DB DD
+                    ' and C0 becomes DB DC. Example: received 00 41 C0 42 gives C0 00 41 DB DC 42
+                    ' C0.
+                    For I = 1 To b.Length - 2
+                        strRetPage += " " + Hex(b(I))
+                        If b(I) = &HDB Then
+                            ToSendStr += Chr(&HDB) + Chr(&HDD)
+                        ElseIf b(I) = &HC0 Then
+                            ToSendStr += Chr(&HDB) + Chr(&HDC)
+                        Else
+                            ToSendStr += Chr(b(I))
+                        End If
+
+                    Next
+
+                    ToSendStr += Chr(&HC0)
+
+                    ' Every serial control whose DesiredPort entry equals CommPort gets the same
+                    ' frame, and more than one can match.
+                    If CommPort = DesiredPort(0) Then
+                        Comm.Output = ToSendStr
+                    End If
+                    If CommPort = DesiredPort(1) Then
+                        AxMSComm1.Output = ToSendStr
+                    End If
+                    If CommPort = DesiredPort(2) Then
+                        AxMSComm2.Output = ToSendStr
+                    End If
+                    If CommPort = DesiredPort(3) Then
+                        AxMSComm3.Output = ToSendStr
+                    End If
+                Else
+                    strRetPage += vbCrLf & ".:.:."
+                    DataString = ASCII.GetString(b)
+
+                    strRetPage = strRetPage & ".::." & TT1 & vbCrLf
+
+                    strRetPage += DataString
+                    LengthOfData = 0
+                End If
+            End If
+
+            Return strRetPage
+        Else
+            ' TT1 counts consecutive ticks that had data and restarts here when a tick finds none.
+            TT1 = 0
+        End If
+
+        Exit Function
+Err:
+        ' The timers are stopped before MsgBox because the message box keeps pumping messages, and
+        ' ticks would otherwise keep reaching the failed socket.
+        Timer1.Enabled = False
+        Timer2.Enabled = False
+        Timer3.Enabled = False
+        Timer4.Enabled = False
+        MsgBox("AGWPE KISS-Mode Looback Interface is no longer connected to AGWPE.  The program will now close.")
+        Me.Close()
+    End Function
+
+    Function SendRawData(ByVal Length As Integer, ByVal RadioPort As Integer) As String
+        Dim BytesLength(3) As Byte
+
+        If Length < 256 Then
+            BytesLength(0) = Length
+            BytesLength(1) = 0
+            BytesLength(2) = 0
+            BytesLength(3) = 0
+        End If
+
+        ' Example: Length 300 gives 300 Mod 255 = 45, so byte 28 is 255 and byte 29 is 45. A
+        ' Length of 65026 or more leaves all four length bytes zero.
+        If Length > 255 And Length < 65026 Then
+            BytesLength(0) = Length - (Length Mod 255)
+            BytesLength(1) = (Length Mod 255)
+            BytesLength(2) = 0
+            BytesLength(3) = 0
+        End If
+
+        ' ByteReg is shared with EnableAX25 and EnableMonitoring, so every builder sets all 36
+        ' bytes to keep nothing from an earlier header.
+        ByteReg(0) = RadioPort
+        ByteReg(1) = 0
+        ByteReg(2) = 0
+        ByteReg(3) = 0
+        ByteReg(4) = &H4B
+        ByteReg(5) = 0
+        ByteReg(6) = 0
+        ByteReg(7) = 0
+        ByteReg(8) = 0
+        ByteReg(9) = 0
+        ByteReg(10) = 0
+        ByteReg(11) = 0
+        ByteReg(12) = 0
+        ByteReg(13) = 0
+        ByteReg(14) = 0
+        ByteReg(15) = 0
+        ByteReg(16) = 0
+        ByteReg(17) = 0
+        ByteReg(18) = 0
+        ByteReg(19) = 0
+        ByteReg(20) = 0
+        ByteReg(21) = 0
+        ByteReg(22) = 0
+        ByteReg(23) = 0
+        ByteReg(24) = 0
+        ByteReg(25) = 0
+        ByteReg(26) = 0
+        ByteReg(27) = 0
+        ByteReg(28) = BytesLength(0)
+        ByteReg(29) = BytesLength(1)
+        ByteReg(30) = BytesLength(2)
+        ByteReg(31) = BytesLength(3)
+        ByteReg(32) = 0
+        ByteReg(33) = 0
+        ByteReg(34) = 0
+        ByteReg(35) = 0
+        s.Send(ByteReg, ByteReg.Length, 0)
+        Return Nothing
+    End Function
+
+    Function EnableAX25() As String
+        ByteReg(0) = 0
+        ByteReg(1) = 0
+        ByteReg(2) = 0
+        ByteReg(3) = 0
+        ' Control code &H6B in byte 4, with every other field zero and no data following. Returns
+        ' "Sent!  ASCII CODE: 107 In Hex: 6B".
+        ByteReg(4) = &H6B
+        ByteReg(5) = 0
+        ByteReg(6) = 0
+        ByteReg(7) = 0
+        ByteReg(8) = 0
+        ByteReg(9) = 0
+        ByteReg(10) = 0
+        ByteReg(11) = 0
+        ByteReg(12) = 0
+        ByteReg(13) = 0
+        ByteReg(14) = 0
+        ByteReg(15) = 0
+        ByteReg(16) = 0
+        ByteReg(17) = 0
+        ByteReg(18) = 0
+        ByteReg(19) = 0
+        ByteReg(20) = 0
+        ByteReg(21) = 0
+        ByteReg(22) = 0
+        ByteReg(23) = 0
+        ByteReg(24) = 0
+        ByteReg(25) = 0
+        ByteReg(26) = 0
+        ByteReg(27) = 0
+        ByteReg(28) = 0
+        ByteReg(29) = 0
+        ByteReg(30) = 0
+        ByteReg(31) = 0
+        ByteReg(32) = 0
+        ByteReg(33) = 0
+        ByteReg(34) = 0
+        ByteReg(35) = 0
+        s.Send(ByteReg, ByteReg.Length, 0)
+        Return "Sent!  ASCII CODE: " & ByteReg(4) & " In Hex: " & Hex(ByteReg(4))
+    End Function
+
+    Function EnableMonitoring() As String
+        ByteReg(0) = 0
+        ByteReg(1) = 0
+        ByteReg(2) = 0
+        ByteReg(3) = 0
+        ' Control code &H6D in byte 4, with every other field zero and no data following.
+        ByteReg(4) = &H6D
+        ByteReg(5) = 0
+        ByteReg(6) = 0
+        ByteReg(7) = 0
+        ByteReg(8) = 0
+        ByteReg(9) = 0
+        ByteReg(10) = 0
+        ByteReg(11) = 0
+        ByteReg(12) = 0
+        ByteReg(13) = 0
+        ByteReg(14) = 0
+        ByteReg(15) = 0
+        ByteReg(16) = 0
+        ByteReg(17) = 0
+        ByteReg(18) = 0
+        ByteReg(19) = 0
+        ByteReg(20) = 0
+        ByteReg(21) = 0
+        ByteReg(22) = 0
+        ByteReg(23) = 0
+        ByteReg(24) = 0
+        ByteReg(25) = 0
+        ByteReg(26) = 0
+        ByteReg(27) = 0
+        ByteReg(28) = 0
+        ByteReg(29) = 0
+        ByteReg(30) = 0
+        ByteReg(31) = 0
+        ByteReg(32) = 0
+        ByteReg(33) = 0
+        ByteReg(34) = 0
+        ByteReg(35) = 0
+        s.Send(ByteReg, ByteReg.Length, 0)
+        Return Nothing
+    End Function
+
+    Function DoSocketGet(ByVal server As String) As String
+        ' On Error Resume Next lets a failed Resolve, port conversion or Connect fall through. The
+        ' Connected test then decides, and Err.Number is returned as text.
+        On Error Resume Next
+        ' Get the IP Address of the server connecting to
+        Dim addresses As IPAddress
+        ' Only the first resolved address is tried.
+        addresses = System.Net.Dns.Resolve(server).AddressList(0)
+
+        ' Create a new IPEndPoint object
+        Dim endpoint As New IPEndPoint(addresses, TCPIPPort.Text)
+
+        ' Connect to the Server
+        s.Connect(endpoint)
+        strRetPage = "Connected!"
+        If s.Connected = False Then
+            strRetPage = Err.Number
+            Return strRetPage
+        Else
+            Return strRetPage
+        End If
+
+    End Function
+
+
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        Dim ToBeRun
+        ToBeRun = ListenForData()
+        If ToBeRun <> "" Then
+        End If
+    End Sub
+
+    Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
+        Dim TrueAns As Boolean = True
+        Dim TypedOut As String
+        Dim Idx
+        Dim PreviousChar21 As Byte
+        Dim PreviousChar22 As Byte
+        Dim PreviousChar23 As Byte
+        On Error Resume Next
+        If Comm.PortOpen = TrueAns Then
+            TypedOut = ""
+            TypedOut = Comm.Input
+            If TypedOut <> "" Then
+                InputStr &= TypedOut
+                ' Asc looks only at the first character Input returned, so both this test and
+                ' PreviousChar use that character alone.
+                If Asc(TypedOut) = &HC0 Then
+                    ' A C0 with no frame open, or straight after another C0, starts a new frame,
+                    ' so back-to-back C0 bytes never produce an empty frame.
+                    If TT2 = 0 Or PreviousChar = &HC0 Then
+                        TT2 = 1
+                        InputStr = TypedOut
+                    Else
+                        If TT2 = 1 Then
+                            Timer2.Enabled = False
+                            Dim B(Len(InputStr)) As Byte
+                            PreviousChar = 0
+                            Dim OffsetVal As Integer
+                            OffsetVal = 0
+                            ' Reads characters 2 through Len(InputStr), skipping the opening C0
+                            ' and keeping the closing one. Each DB DC pair is folded into one C0
+                            ' written over the DB slot, and OffsetVal counts the folds. Other
+                            ' bytes are copied unchanged.
+                            For Idx = 0 To Len(InputStr) - 2
+                                If PreviousChar = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                                    OffsetVal += 1
+                                    B(Idx - OffsetVal) = &HC0
+                                Else
+                                    B(Idx - OffsetVal) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    PreviousChar = B(Idx - OffsetVal)
+                                End If
+                            Next
+                            ' The first decoded byte, the KISS command byte, is replaced by the
+                            ' radio port number.
+                            B(0) = DesiredPort(0)
+                            ' The header goes first because it carries the length the engine uses
+                            ' to read the data that follows. Example: C0 00 41 42 C0 gives B seven
+                            ' slots, count 4, so the port byte, 41, 42 and the closing C0 are
+                            ' sent.
+                            SendRawData(B.Length - 3, DesiredPort(0))
+                            s.Send(B, B.Length - 3, 0)
+                            InputStr = ""
+                            TT2 = 0
+                            Timer2.Enabled = True
+                        End If
+                    End If
+                End If
+                PreviousChar = Asc(TypedOut)
+            End If
+        End If
+        If AxMSComm1.PortOpen = TrueAns Then
+            TypedOut = ""
+            TypedOut = AxMSComm1.Input
+            If TypedOut <> "" Then
+                InputStr &= TypedOut
+                If Asc(TypedOut) = &HC0 Then
+                    If TT21 = 0 Or PreviousChar21 = &HC0 Then
+                        TT21 = 1
+                        InputStr = TypedOut
+                    Else
+                        If TT21 = 1 Then
+                            PreviousChar21 = 0
+                            Dim B1(Len(InputStr)) As Byte
+                            Dim OffsetVal21 As Integer
+                            OffsetVal21 = 0
+                            For Idx = 0 To Len(InputStr) - 2
+                                If PreviousChar21 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                                    OffsetVal21 += 1
+                                    B1(Idx - OffsetVal21) = &HC0
+                                Else
+                                    B1(Idx - OffsetVal21) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    PreviousChar21 = B1(Idx - OffsetVal21)
+                                End If
+                            Next
+                            B1(0) = DesiredPort(0)
+                            ' Each folded DB DC pair shortens the decoded data by one byte, so the
+                            ' count also subtracts OffsetVal21.
+                            SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(0))
+                            s.Send(B1, B1.Length - 3 - OffsetVal21, 0)
+                            InputStr = ""
+                            TT21 = 0
+                        End If
+                    End If
+                End If
+                PreviousChar21 = Asc(TypedOut)
+            End If
+        End If
+
+        If AxMSComm2.PortOpen = TrueAns Then
+            TypedOut = ""
+            TypedOut = AxMSComm2.Input
+            If TypedOut <> "" Then
+                InputStr &= TypedOut
+                If Asc(TypedOut) = &HC0 Then
+                    If TT22 = 0 Or PreviousChar22 = &HC0 Then
+                        TT22 = 1
+                        InputStr = TypedOut
+                    Else
+                        If TT22 = 1 Then
+                            Dim B2(Len(InputStr)) As Byte
+                            PreviousChar22 = 0
+                            Dim OffsetVal22 As Integer
+                            OffsetVal22 = 0
+                            For Idx = 0 To Len(InputStr) - 2
+                                If PreviousChar22 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                                    OffsetVal22 += 1
+                                    B2(Idx - OffsetVal22) = &HC0
+                                Else
+                                    B2(Idx - OffsetVal22) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    PreviousChar22 = B2(Idx - OffsetVal22)
+                                End If
+                            Next
+                            B2(0) = DesiredPort(0)
+                            SendRawData(B2.Length - 3, DesiredPort(0))
+                            s.Send(B2, B2.Length - 3, 0)
+                            InputStr = ""
+                            TT22 = 0
+                        End If
+                    End If
+                End If
+                PreviousChar22 = Asc(TypedOut)
+            End If
+        End If
+
+
+        If AxMSComm3.PortOpen = TrueAns Then
+            TypedOut = ""
+            TypedOut = AxMSComm3.Input
+            If TypedOut <> "" Then
+                InputStr &= TypedOut
+                If Asc(TypedOut) = &HC0 Then
+                    If TT23 = 0 Or PreviousChar23 = &HC0 Then
+                        TT23 = 1
+                        InputStr = TypedOut
+                    Else
+                        If TT23 = 1 Then
+                            Dim B3(Len(InputStr)) As Byte
+                            PreviousChar23 = 0
+                            Dim OffsetVal23 As Integer
+                            OffsetVal23 = 0
+                            For Idx = 0 To Len(InputStr) - 2
+                                If PreviousChar23 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                                    OffsetVal23 += 1
+                                    B3(Idx - OffsetVal23) = &HC0
+                                Else
+                                    B3(Idx - OffsetVal23) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    PreviousChar23 = B3(Idx - OffsetVal23)
+                                End If
+                            Next
+                            B3(0) = DesiredPort(0)
+                            SendRawData(B3.Length - 3, DesiredPort(0))
+                            s.Send(B3, B3.Length - 3, 0)
+                            InputStr = ""
+                            TT23 = 0
+                        End If
+                    End If
+                End If
+                PreviousChar23 = Asc(TypedOut)
+            End If
+        End If
+
+    End Sub
+
+    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
+        Me.Visible = False
+        ' Only the action that applies to the current visibility stays enabled.
+        MenuItem4.Enabled = False
+        MenuItem5.Enabled = True
+    End Sub
+
+    Private Sub MenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+        Me.Visible = True
+        Me.BringToFront()
+        Me.Focus()
+        MenuItem4.Enabled = True
+        MenuItem5.Enabled = False
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        MenuItem4_Click("MouseUp", EventArgs.Empty)
+    End Sub
+
+    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
+        Me.Close()
+    End Sub
+
+    Private Sub MenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        SaveSettings()
+    End Sub
+
+    Private Sub MenuItem7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ReadSettings()
+    End Sub
+
+    Private Sub AGWPESL_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        Dim TrueAns As Boolean = True
+        On Error Resume Next
+        ' On Error Resume Next lets the ports and socket still be closed if saving fails.
+        SaveSettings()
+        If Comm.PortOpen = TrueAns Then
+            Comm.PortOpen = False
+        End If
+
+        If AxMSComm1.PortOpen = TrueAns Then
+            AxMSComm1.PortOpen = False
+        End If
+
+        If AxMSComm2.PortOpen = TrueAns Then
+            AxMSComm2.PortOpen = False
+        End If
+
+        If AxMSComm3.PortOpen = TrueAns Then
+            AxMSComm3.PortOpen = False
+        End If
+        s.Close()
+    End Sub
+
+    Private Sub SetupPorts_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles SetupPorts.MouseUp
+        SetPortsVals()
+    End Sub
+
+    Function SetPortsVals()
+        On Error Resume Next
+        Dim PortDesc
+        Dim PortComm
+        Dim ReadStr
+        ReadStr = SetupPorts.SelectedItem
+        ' Example: "Port 0:::1`0`5`" sets the COM port to 1, the radio port to 0 and the rate
+        ' index to 5.
+        PortDesc = InStr(1, ReadStr, ":::", CompareMethod.Text) + 2
+        PortComm = InStr(PortDesc + 2, ReadStr, "`", CompareMethod.Text) - 1
+
+        CommPortTU.Text = Mid(ReadStr, PortDesc + 1, PortComm - PortDesc)
+        PortDesc = InStr(PortComm + 2, ReadStr, "`", CompareMethod.Text) - 1
+        AGWPETU.Text = Mid(ReadStr, PortComm + 2, PortDesc - PortComm - 1)
+        PortComm = InStr(PortDesc + 2, ReadStr, "`", CompareMethod.Text) - 1
+        PORTRATE.SelectedIndex = Mid(ReadStr, PortDesc + 2, PortComm - PortDesc - 1)
+    End Function
+
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+        Dim PortCt
+        PortCt = -1
+        PortCt = SetupPorts.SelectedIndex
+
+
+        If (Not CommPortTU.Text = "") And (Not AGWPETU.Text = "") And (PortCt > -1) Then
+            SetupPorts.Items.RemoveAt(PortCt)
+            ' The item is replaced at the same index, and its label takes that index.
+            SetupPorts.Items.Insert(PortCt, "Port " & PortCt & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
+        Else
+            MsgBox("Please fill in all required fields and select a port to update before updating")
+        End If
+    End Sub
+
+    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
+        If SetupPorts.Items.Count < 4 Then
+            If (Not CommPortTU.Text = "") And Not (AGWPETU.Text = "") Then
+                SetupPorts.Items.Add("Port " & ITY & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
+            Else
+                MsgBox("Please fill in all required fields before adding a port to the interface")
+            End If
+        Else
+            MsgBox("Sorry, a Maximum of Four Ports is imposed on this Version")
+        End If
+        ' ITY advances even when the add is refused, so labels can skip numbers.
+        ITY = ITY + 1
+
+    End Sub
+
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
+        If SetupPorts.SelectedIndex = -1 Then
+            MsgBox("Please select a port before deleting")
+        Else
+            ' Saving, clearing and reloading renumbers the remaining ports from 0.
+            SetupPorts.Items.RemoveAt(SetupPorts.SelectedIndex)
+            SetupPorts.Visible = False
+            SaveSettings()
+            SetupPorts.Items.Clear()
+            ReadSettings()
+            SetupPorts.Visible = True
+        End If
+
+    End Sub
+
+    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        MenuItem4_Click("MouseUp", EventArgs.Empty)
+    End Sub
+
+    Private Sub MenuItem7_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem7.Click
+        Dim AboutBox As New About()
+        AboutBox.ShowDialog()
+    End Sub
+
+    Private Sub SysTray_MouseUpEvent(ByVal sender As Object, ByVal e As AxSysTrayCtl.__cSysTray_MouseUpEvent) Handles SysTray.MouseUpEvent
+        MenuItem5_Click("MouseUp", EventArgs.Empty)
+    End Sub
+
+    Private Sub NeverCalled()
+    End Sub
+
+    Private Sub Timer3_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer3.Tick
+        ' One-shot: hides the form to the tray once and sets the menu items to match.
+        Timer3.Enabled = False
+        MenuItem4.Enabled = False
+        MenuItem5.Enabled = True
+        Me.Visible = False
+    End Sub
+
+    Private Sub Timer4_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer4.Tick
+        ' One-shot: closes the splash after the 5000 ms interval.
+        Timer4.Enabled = False
+        frmSplash.Close()
+    End Sub
+End Class
