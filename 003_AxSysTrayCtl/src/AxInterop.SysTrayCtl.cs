@@ -2,17 +2,17 @@ namespace AxSysTrayCtl
 {
     
     
-    [System.Windows.Forms.AxHost.ClsidAttribute("{8a7477a5-9877-4c2e-9dda-be13e8de9c46}")]
+    [StandIn.AxHost.ClsidAttribute("{8a7477a5-9877-4c2e-9dda-be13e8de9c46}")]
     [System.ComponentModel.DefaultEventAttribute("MouseMoveEvent")]
     [System.ComponentModel.DesignTimeVisibleAttribute(true)]
-    public class AxcSysTray : System.Windows.Forms.AxHost
+    public class AxcSysTray : StandIn.AxHost
     {
         
         private SysTrayCtl._cSysTray ocx;
         
         private AxcSysTrayEventMulticaster eventMulticaster;
 
-        private System.Windows.Forms.AxHost.ConnectionPointCookie cookie;
+        private StandIn.AxHost.ConnectionPointCookie cookie;
         
         public AxcSysTray() : 
                 base("8a7477a5-9877-4c2e-9dda-be13e8de9c46")
@@ -31,27 +31,27 @@ namespace AxSysTrayCtl
         {
             if ((this.ocx == null))
             {
-                throw new System.Windows.Forms.AxHost.InvalidActiveXStateException("get_InTray", System.Windows.Forms.AxHost.ActiveXInvokeKind.MethodInvoke);
+                throw new StandIn.AxHost.InvalidActiveXStateException("get_InTray", StandIn.AxHost.ActiveXInvokeKind.MethodInvoke);
             }
-            return this.ocx.InTray;
+            return this.ocx.get_InTray();
         }
         
         public virtual string get_TrayTip()
         {
             if ((this.ocx == null))
             {
-                throw new System.Windows.Forms.AxHost.InvalidActiveXStateException("get_TrayTip", System.Windows.Forms.AxHost.ActiveXInvokeKind.MethodInvoke);
+                throw new StandIn.AxHost.InvalidActiveXStateException("get_TrayTip", StandIn.AxHost.ActiveXInvokeKind.MethodInvoke);
             }
-            return this.ocx.TrayTip;
+            return this.ocx.get_TrayTip();
         }
         
         public virtual System.Drawing.Image get_TrayIcon()
         {
             if ((this.ocx == null))
             {
-                throw new System.Windows.Forms.AxHost.InvalidActiveXStateException("get_TrayIcon", System.Windows.Forms.AxHost.ActiveXInvokeKind.MethodInvoke);
+                throw new StandIn.AxHost.InvalidActiveXStateException("get_TrayIcon", StandIn.AxHost.ActiveXInvokeKind.MethodInvoke);
             }
-            return GetPictureFromIPicture(this.ocx.TrayIcon);
+            return GetPictureFromIPicture(this.ocx.get_TrayIcon());
         }
         
         protected override void CreateSink()
@@ -59,7 +59,7 @@ namespace AxSysTrayCtl
             try
             {
                 this.eventMulticaster = new AxcSysTrayEventMulticaster(this);
-                this.cookie = new System.Windows.Forms.AxHost.ConnectionPointCookie(this.ocx, this.eventMulticaster, typeof(SysTrayCtl.__cSysTray));
+                this.cookie = new StandIn.AxHost.ConnectionPointCookie(this.ocx, this.eventMulticaster, typeof(SysTrayCtl.__cSysTray));
             }
             catch (System.Exception)
             {
