@@ -59,6 +59,53 @@ Public Class AGWPESL
 
 #End Region
 
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        frmSplash.Show()
+        Timer4.Enabled = True
+        PORTRATE.Items.AddRange(New Object() {"110", "300", "600", "1200", "2400", "9600", "14400", "19200", "28800", "38400", "56000", "128000", "256000"})
+        ' 9600, the MSComm default.
+        PORTRATE.SelectedIndex = 5
+        ' Timer1 stays off until the interface is enabled: polling a socket that never connected
+        ' would take ListenForData's error path and close the program.
+        Timer1.Enabled = False
+        ReadSettings()
+        If AutoS.Checked Then
+            Button1_Click(Button1, EventArgs.Empty)
+            Timer3.Enabled = True
+        End If
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If DoSocketGet(MachineName.Text) <> "Connected!" Then
+            MsgBox("AGWPE could not be reached at " & MachineName.Text & ":" & TCPIPPort.Text & ". Please check that AGWPE is running.")
+            Exit Sub
+        End If
+        EnableAX25()
+        EnableMonitoring()
+        Dim SerialPorts() As AxMSCommLib.AxMSComm = {Comm, AxMSComm1, AxMSComm2, AxMSComm3}
+        Dim Idx
+        For Idx = 0 To 3
+            ' A radio port that no frame carries keeps ListenForData from writing to a closed port.
+            DesiredPort(Idx) = -1
+            If Idx < SetupPorts.Items.Count Then
+                ' SetPortsVals puts the selected entry's fields into the COM port, radio port and
+                ' baud rate boxes.
+                SetupPorts.SelectedIndex = Idx
+                SetPortsVals()
+                SerialPorts(Idx).CommPort = CommPortTU.Text
+                SerialPorts(Idx).Settings = PORTRATE.SelectedItem & ",N,8,1"
+                ' Timer2 reads one character a tick and looks at it alone.
+                SerialPorts(Idx).InputLen = 1
+                SerialPorts(Idx).PortOpen = True
+                DesiredPort(Idx) = AGWPETU.Text
+            End If
+        Next
+        Timer1.Enabled = True
+        Timer2.Enabled = True
+        ' A second raw-frame request would turn raw frames off again.
+        Button1.Enabled = False
+    End Sub
+
     Function SaveSettings()
         On Error Resume Next
         Dim Idx
@@ -162,6 +209,8 @@ Public Class AGWPESL
             ' Receive can return fewer than 36 bytes. Bytes records how many arrived, and the rest
             ' of RecvBytes keeps the previous header.
             Bytes = s.Receive(RecvBytes)
+            ' Nothing received on a readable socket: AGWPE has closed the connection.
+            If Bytes = 0 Then GoTo Err
             strRetPage = "AGWPE's response is:" & vbCrLf
             I = 0
             For I = 0 To RecvBytes.Length - 1
@@ -174,6 +223,7 @@ Public Class AGWPESL
             LengthOfData = RecvBytes(28)
             strRetPage += ".:." & LengthOfData
             ControlCode = RecvBytes(4)
+            CommPort = RecvBytes(0)
             If LengthOfData <> 0 Then
                 ' b has LengthOfData + 1 slots; the extra last slot holds the closing C0 marker.
                 Dim b(LengthOfData) As Byte
@@ -469,11 +519,11 @@ Err:
                             ' radio port number.
                             B(0) = DesiredPort(0)
                             ' The header goes first because it carries the length the engine uses
-                            ' to read the data that follows. Example: C0 00 41 42 C0 gives B seven
-                            ' slots, count 4, so the port byte, 41, 42 and the closing C0 are
-                            ' sent.
-                            SendRawData(B.Length - 3, DesiredPort(0))
-                            s.Send(B, B.Length - 3, 0)
+                            ' to read the data that follows. Example: C0 00 41 42 C0 gives B six
+                            ' slots, count 3, so the port byte, 41 and 42 are sent. Each folded
+                            ' DB DC pair shortens the data by one more byte.
+                            SendRawData(B.Length - 3 - OffsetVal, DesiredPort(0))
+                            s.Send(B, B.Length - 3 - OffsetVal, 0)
                             InputStr = ""
                             TT2 = 0
                             Timer2.Enabled = True
@@ -507,10 +557,10 @@ Err:
                                     PreviousChar21 = B1(Idx - OffsetVal21)
                                 End If
                             Next
-                            B1(0) = DesiredPort(0)
+                            B1(0) = DesiredPort(1)
                             ' Each folded DB DC pair shortens the decoded data by one byte, so the
                             ' count also subtracts OffsetVal21.
-                            SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(0))
+                            SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(1))
                             s.Send(B1, B1.Length - 3 - OffsetVal21, 0)
                             InputStr = ""
                             TT21 = 0
@@ -545,9 +595,9 @@ Err:
                                     PreviousChar22 = B2(Idx - OffsetVal22)
                                 End If
                             Next
-                            B2(0) = DesiredPort(0)
-                            SendRawData(B2.Length - 3, DesiredPort(0))
-                            s.Send(B2, B2.Length - 3, 0)
+                            B2(0) = DesiredPort(2)
+                            SendRawData(B2.Length - 3 - OffsetVal22, DesiredPort(2))
+                            s.Send(B2, B2.Length - 3 - OffsetVal22, 0)
                             InputStr = ""
                             TT22 = 0
                         End If
@@ -582,9 +632,9 @@ Err:
                                     PreviousChar23 = B3(Idx - OffsetVal23)
                                 End If
                             Next
-                            B3(0) = DesiredPort(0)
-                            SendRawData(B3.Length - 3, DesiredPort(0))
-                            s.Send(B3, B3.Length - 3, 0)
+                            B3(0) = DesiredPort(3)
+                            SendRawData(B3.Length - 3 - OffsetVal23, DesiredPort(3))
+                            s.Send(B3, B3.Length - 3 - OffsetVal23, 0)
                             InputStr = ""
                             TT23 = 0
                         End If
