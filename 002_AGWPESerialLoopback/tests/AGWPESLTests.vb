@@ -99,7 +99,7 @@ Public Class AGWPESLTests
         SerialPair(1)
         Start()
         AddPort("1", "0")
-        Dim Client = Enable()
+        Enable()
         Assert.True(Window.Comm.PortOpen)
         Assert.False(Window.AxMSComm1.PortOpen Or Window.Button1.Enabled)
     End Sub
