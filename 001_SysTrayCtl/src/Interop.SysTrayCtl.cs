@@ -99,7 +99,7 @@ namespace SysTrayCtl
             {
                 lock (this)
                 {
-                    int count = this.m_aEventSinkHelpers.Count;
+                    int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                     int index = 0;
                     if (0 < count)
                     {
@@ -143,7 +143,7 @@ namespace SysTrayCtl
             {
                 lock (this)
                 {
-                    int count = this.m_aEventSinkHelpers.Count;
+                    int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                     int index = 0;
                     if (0 < count)
                     {
@@ -187,7 +187,7 @@ namespace SysTrayCtl
             {
                 lock (this)
                 {
-                    int count = this.m_aEventSinkHelpers.Count;
+                    int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                     int index = 0;
                     if (0 < count)
                     {
@@ -231,7 +231,7 @@ namespace SysTrayCtl
             {
                 lock (this)
                 {
-                    int count = this.m_aEventSinkHelpers.Count;
+                    int count = this.m_aEventSinkHelpers == null ? 0 : this.m_aEventSinkHelpers.Count;
                     int index = 0;
                     if (0 < count)
                     {
@@ -263,6 +263,15 @@ namespace SysTrayCtl
 
         public void Dispose()
         {
+            lock (this)
+            {
+                if (this.m_ConnectionPoint != null)
+                {
+                    foreach (__cSysTray_SinkHelper sink in this.m_aEventSinkHelpers) { this.m_ConnectionPoint.Unadvise(sink.m_dwCookie); }
+                    this.m_ConnectionPoint = null;
+                    this.m_aEventSinkHelpers = null;
+                }
+            }
             System.GC.SuppressFinalize(this);
         }
     }

@@ -23,7 +23,14 @@ Public Class AGWPESL
     Dim TT21 As Integer
     Dim TT22 As Integer
     Dim TT23 As Integer
+    ''' <summary>
+    ''' The frame being read on each serial control: InputStr for Comm, InputStr1 to InputStr3 for
+    ''' AxMSComm1 to AxMSComm3.
+    ''' </summary>
     Dim InputStr As String
+    Dim InputStr1 As String
+    Dim InputStr2 As String
+    Dim InputStr3 As String
     Dim ToSendStr As String
 
     ''' <summary>
@@ -201,16 +208,21 @@ Public Class AGWPESL
         On Error GoTo Err
         ControlCode = 0
         Dim CommPort As Integer
+        Dim Got As Integer
         strRetPage = ""
         LengthOfData = 0
         ' A 1 microsecond poll keeps the timer tick from blocking when nothing is pending.
         If s.[Poll](1, SelectMode.SelectRead) Then
             TT1 = TT1 + 1
-            ' Receive can return fewer than 36 bytes. Bytes records how many arrived, and the rest
-            ' of RecvBytes keeps the previous header.
+            ' Receive can return fewer than 36 bytes, so it is called until the whole header is in.
             Bytes = s.Receive(RecvBytes)
             ' Nothing received on a readable socket: AGWPE has closed the connection.
             If Bytes = 0 Then GoTo Err
+            Do While Bytes < RecvBytes.Length
+                Got = s.Receive(RecvBytes, Bytes, RecvBytes.Length - Bytes, 0)
+                If Got = 0 Then GoTo Err
+                Bytes += Got
+            Loop
             strRetPage = "AGWPE's response is:" & vbCrLf
             I = 0
             For I = 0 To RecvBytes.Length - 1
@@ -218,17 +230,21 @@ Public Class AGWPESL
             Next
             strRetPage += ":::" & Bytes & vbCrLf & vbCrLf
 
-            ' Only the low byte of the length field is read, so the data length is taken as 0 to
-            ' 255.
-            LengthOfData = RecvBytes(28)
+            ' The data length is bytes 28 to 31, low byte first.
+            LengthOfData = BitConverter.ToInt32(RecvBytes, 28)
             strRetPage += ".:." & LengthOfData
             ControlCode = RecvBytes(4)
             CommPort = RecvBytes(0)
             If LengthOfData <> 0 Then
                 ' b has LengthOfData + 1 slots; the extra last slot holds the closing C0 marker.
                 Dim b(LengthOfData) As Byte
-                ' Receive may return fewer than LengthOfData bytes; the unfilled slots keep zero.
-                s.Receive(b, LengthOfData, 0)
+                ' Receive may return fewer than LengthOfData bytes, so it is called until all are in.
+                Bytes = s.Receive(b, LengthOfData, 0)
+                Do While Bytes < LengthOfData
+                    Got = s.Receive(b, Bytes, LengthOfData - Bytes, 0)
+                    If Got = 0 Then GoTo Err
+                    Bytes += Got
+                Loop
                 If ControlCode = &H4B Then
                     strRetPage += "KISS HEX VALUES: " + vbCrLf
                     ' C0 opens the KISS frame and 00 is the KISS command byte for a data frame.
@@ -306,11 +322,11 @@ Err:
             BytesLength(3) = 0
         End If
 
-        ' Example: Length 300 gives 300 Mod 255 = 45, so byte 28 is 255 and byte 29 is 45. A
-        ' Length of 65026 or more leaves all four length bytes zero.
-        If Length > 255 And Length < 65026 Then
-            BytesLength(0) = Length - (Length Mod 255)
-            BytesLength(1) = (Length Mod 255)
+        ' The length goes low byte first. Example: Length 300 gives byte 28 = 44 and byte 29 = 1.
+        ' A Length of 65536 or more leaves all four length bytes zero.
+        If Length > 255 And Length < 65536 Then
+            BytesLength(0) = Length Mod 256
+            BytesLength(1) = Length \ 256
             BytesLength(2) = 0
             BytesLength(3) = 0
         End If
@@ -478,9 +494,9 @@ Err:
         Dim TrueAns As Boolean = True
         Dim TypedOut As String
         Dim Idx
-        Dim PreviousChar21 As Byte
-        Dim PreviousChar22 As Byte
-        Dim PreviousChar23 As Byte
+        Static PreviousChar21 As Byte
+        Static PreviousChar22 As Byte
+        Static PreviousChar23 As Byte
         On Error Resume Next
         If Comm.PortOpen = TrueAns Then
             TypedOut = ""
@@ -504,12 +520,16 @@ Err:
                             OffsetVal = 0
                             ' Reads characters 2 through Len(InputStr), skipping the opening C0
                             ' and keeping the closing one. Each DB DC pair is folded into one C0
-                            ' written over the DB slot, and OffsetVal counts the folds. Other
-                            ' bytes are copied unchanged.
+                            ' written over the DB slot, each DB DD pair into the DB already there,
+                            ' and OffsetVal counts the folds. Other bytes are copied unchanged.
                             For Idx = 0 To Len(InputStr) - 2
                                 If PreviousChar = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
                                     OffsetVal += 1
                                     B(Idx - OffsetVal) = &HC0
+                                    PreviousChar = 0
+                                ElseIf PreviousChar = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDD Then
+                                    OffsetVal += 1
+                                    PreviousChar = 0
                                 Else
                                     B(Idx - OffsetVal) = Asc(Mid(InputStr, Idx + 2, 1))
                                     PreviousChar = B(Idx - OffsetVal)
@@ -521,7 +541,7 @@ Err:
                             ' The header goes first because it carries the length the engine uses
                             ' to read the data that follows. Example: C0 00 41 42 C0 gives B six
                             ' slots, count 3, so the port byte, 41 and 42 are sent. Each folded
-                            ' DB DC pair shortens the data by one more byte.
+                            ' pair shortens the data by one more byte.
                             SendRawData(B.Length - 3 - OffsetVal, DesiredPort(0))
                             s.Send(B, B.Length - 3 - OffsetVal, 0)
                             InputStr = ""
@@ -537,32 +557,36 @@ Err:
             TypedOut = ""
             TypedOut = AxMSComm1.Input
             If TypedOut <> "" Then
-                InputStr &= TypedOut
+                InputStr1 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
                     If TT21 = 0 Or PreviousChar21 = &HC0 Then
                         TT21 = 1
-                        InputStr = TypedOut
+                        InputStr1 = TypedOut
                     Else
                         If TT21 = 1 Then
                             PreviousChar21 = 0
-                            Dim B1(Len(InputStr)) As Byte
+                            Dim B1(Len(InputStr1)) As Byte
                             Dim OffsetVal21 As Integer
                             OffsetVal21 = 0
-                            For Idx = 0 To Len(InputStr) - 2
-                                If PreviousChar21 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                            For Idx = 0 To Len(InputStr1) - 2
+                                If PreviousChar21 = &HDB And Asc(Mid(InputStr1, Idx + 2, 1)) = &HDC Then
                                     OffsetVal21 += 1
                                     B1(Idx - OffsetVal21) = &HC0
+                                    PreviousChar21 = 0
+                                ElseIf PreviousChar21 = &HDB And Asc(Mid(InputStr1, Idx + 2, 1)) = &HDD Then
+                                    OffsetVal21 += 1
+                                    PreviousChar21 = 0
                                 Else
-                                    B1(Idx - OffsetVal21) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    B1(Idx - OffsetVal21) = Asc(Mid(InputStr1, Idx + 2, 1))
                                     PreviousChar21 = B1(Idx - OffsetVal21)
                                 End If
                             Next
                             B1(0) = DesiredPort(1)
-                            ' Each folded DB DC pair shortens the decoded data by one byte, so the
+                            ' Each folded pair shortens the decoded data by one byte, so the
                             ' count also subtracts OffsetVal21.
                             SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(1))
                             s.Send(B1, B1.Length - 3 - OffsetVal21, 0)
-                            InputStr = ""
+                            InputStr1 = ""
                             TT21 = 0
                         End If
                     End If
@@ -575,30 +599,34 @@ Err:
             TypedOut = ""
             TypedOut = AxMSComm2.Input
             If TypedOut <> "" Then
-                InputStr &= TypedOut
+                InputStr2 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
                     If TT22 = 0 Or PreviousChar22 = &HC0 Then
                         TT22 = 1
-                        InputStr = TypedOut
+                        InputStr2 = TypedOut
                     Else
                         If TT22 = 1 Then
-                            Dim B2(Len(InputStr)) As Byte
+                            Dim B2(Len(InputStr2)) As Byte
                             PreviousChar22 = 0
                             Dim OffsetVal22 As Integer
                             OffsetVal22 = 0
-                            For Idx = 0 To Len(InputStr) - 2
-                                If PreviousChar22 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                            For Idx = 0 To Len(InputStr2) - 2
+                                If PreviousChar22 = &HDB And Asc(Mid(InputStr2, Idx + 2, 1)) = &HDC Then
                                     OffsetVal22 += 1
                                     B2(Idx - OffsetVal22) = &HC0
+                                    PreviousChar22 = 0
+                                ElseIf PreviousChar22 = &HDB And Asc(Mid(InputStr2, Idx + 2, 1)) = &HDD Then
+                                    OffsetVal22 += 1
+                                    PreviousChar22 = 0
                                 Else
-                                    B2(Idx - OffsetVal22) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    B2(Idx - OffsetVal22) = Asc(Mid(InputStr2, Idx + 2, 1))
                                     PreviousChar22 = B2(Idx - OffsetVal22)
                                 End If
                             Next
                             B2(0) = DesiredPort(2)
                             SendRawData(B2.Length - 3 - OffsetVal22, DesiredPort(2))
                             s.Send(B2, B2.Length - 3 - OffsetVal22, 0)
-                            InputStr = ""
+                            InputStr2 = ""
                             TT22 = 0
                         End If
                     End If
@@ -612,30 +640,34 @@ Err:
             TypedOut = ""
             TypedOut = AxMSComm3.Input
             If TypedOut <> "" Then
-                InputStr &= TypedOut
+                InputStr3 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
                     If TT23 = 0 Or PreviousChar23 = &HC0 Then
                         TT23 = 1
-                        InputStr = TypedOut
+                        InputStr3 = TypedOut
                     Else
                         If TT23 = 1 Then
-                            Dim B3(Len(InputStr)) As Byte
+                            Dim B3(Len(InputStr3)) As Byte
                             PreviousChar23 = 0
                             Dim OffsetVal23 As Integer
                             OffsetVal23 = 0
-                            For Idx = 0 To Len(InputStr) - 2
-                                If PreviousChar23 = &HDB And Asc(Mid(InputStr, Idx + 2, 1)) = &HDC Then
+                            For Idx = 0 To Len(InputStr3) - 2
+                                If PreviousChar23 = &HDB And Asc(Mid(InputStr3, Idx + 2, 1)) = &HDC Then
                                     OffsetVal23 += 1
                                     B3(Idx - OffsetVal23) = &HC0
+                                    PreviousChar23 = 0
+                                ElseIf PreviousChar23 = &HDB And Asc(Mid(InputStr3, Idx + 2, 1)) = &HDD Then
+                                    OffsetVal23 += 1
+                                    PreviousChar23 = 0
                                 Else
-                                    B3(Idx - OffsetVal23) = Asc(Mid(InputStr, Idx + 2, 1))
+                                    B3(Idx - OffsetVal23) = Asc(Mid(InputStr3, Idx + 2, 1))
                                     PreviousChar23 = B3(Idx - OffsetVal23)
                                 End If
                             Next
                             B3(0) = DesiredPort(3)
                             SendRawData(B3.Length - 3 - OffsetVal23, DesiredPort(3))
                             s.Send(B3, B3.Length - 3 - OffsetVal23, 0)
-                            InputStr = ""
+                            InputStr3 = ""
                             TT23 = 0
                         End If
                     End If

@@ -127,6 +127,13 @@ Public Class AGWPESLTests
         Dim Frame = Receive(Client, 39)
         Assert.Equal(New Byte() {0, &H4B, 3}, {Frame(0), Frame(4), Frame(28)})
         Assert.Equal(New Byte() {0, &H41, &H42}, Frame.Skip(36))
+        ' DB DD is one DB, even before DC; the length of a long frame goes low byte first.
+        Dim Data = Enumerable.Repeat(CByte(&H4C), 298)
+        FarEnd.Write(New Byte() {&HC0, 0, &HDB, &HDD, &HDC}.Concat(Data).Concat({&HC0}).ToArray(), 0, 304)
+        FarEnd.Flush()
+        Frame = Receive(Client, 337)
+        Assert.Equal(New Byte() {45, 1}, {Frame(28), Frame(29)})
+        Assert.Equal(New Byte() {0, &HDB, &HDC}.Concat(Data), Frame.Skip(36))
     End Sub
 
     <Fact>
@@ -138,6 +145,21 @@ Public Class AGWPESLTests
         Client.Send(RawFrame(0, {0, &H41, &HC0, &HDB}))
         ' No message meanwhile: no frame is written to a port that isn't open.
         Assert.Null(MessageOf(Sub() Assert.Equal(New Byte() {&HC0, 0, &H41, &HDB, &HDC, &HDB, &HDD, &HC0}, ReadFrame(FarEnd))))
+        ' A frame that TCP splits inside its header and inside its data.
+        Dim Split = RawFrame(0, {0, &H41, &H42})
+        Client.Send(Split.Take(20).ToArray())
+        Threading.Tasks.Task.Run(
+            Sub()
+                Threading.Thread.Sleep(200)
+                Client.Send(Split.Skip(20).Take(18).ToArray())
+                Threading.Thread.Sleep(200)
+                Client.Send(Split.Skip(38).ToArray())
+            End Sub)
+        Assert.Equal(New Byte() {&HC0, 0, &H41, &H42, &HC0}, ReadFrame(FarEnd))
+        ' A frame of more than 255 bytes.
+        Dim Data = Enumerable.Repeat(CByte(&H4C), 300).ToArray()
+        Client.Send(RawFrame(0, Data))
+        Assert.Equal(New Byte() {&HC0, 0}.Concat(Data.Skip(1)).Concat({&HC0}), ReadFrame(FarEnd))
     End Sub
 
     <Fact>
@@ -163,6 +185,13 @@ Public Class AGWPESLTests
         For N As Byte = 1 To 4
             Assert.Equal(New Byte() {&HC0, 0, N, &HC0}, ReadFrame(FarEnds(N - 1)))
         Next
+        ' Frames that arrive on all four ports at once, each opened with a doubled C0, stay apart.
+        For N As Byte = 1 To 4
+            FarEnds(N - 1).Write({&HC0, &HC0, 0, N, &HC0}, 0, 5)
+            FarEnds(N - 1).Flush()
+        Next
+        Dim Frames = Receive(Client, 4 * 38)
+        Assert.Equal({"5 2 5 1", "6 2 6 2", "7 2 7 3", "8 2 8 4"}, Enumerable.Range(0, 4).Select(Function(K) String.Join(" ", Frames(K * 38), Frames(K * 38 + 28), Frames(K * 38 + 36), Frames(K * 38 + 37))).OrderBy(Function(Text) Text))
     End Sub
 
     <Fact>
@@ -185,6 +214,10 @@ Public Class AGWPESLTests
         Assert.False(Window.Visible)
         Window.MenuItem5.PerformClick()
         Assert.True(Window.Visible)
+        ' Removing a handler that was never added does nothing.
+        Dim Provider = GetType(SysTrayCtl.__cSysTray_Event).Assembly.GetType("SysTrayCtl.__cSysTray_EventProvider")
+        Dim Events As SysTrayCtl.__cSysTray_Event = Activator.CreateInstance(Provider, New Object() {Nothing})
+        RemoveHandler Events.MouseUp, Sub(ByRef Button As Short, ByRef Id As Integer) Window.Hide()
     End Sub
 
     <Fact>
@@ -274,15 +307,19 @@ Public Class AGWPESLTests
     End Function
 
     ' Reads one KISS frame, C0 to C0, from a far end while the program runs.
+    ' It reads through a stream of its own: Mono's FileStream writes what it has read back out with
+    ' its next write.
     Private Shared Function ReadFrame(ByVal FarEnd As FileStream) As Byte()
         Dim Frame As New List(Of Byte)
-        Dim Reader = Threading.Tasks.Task.Run(
-            Sub()
-                Do
-                    Frame.Add(FarEnd.ReadByte())
-                Loop Until Frame.Count > 1 And Frame.Last() = &HC0
-            End Sub)
-        Assert.True(WaitFor(Function() Reader.IsCompleted))
+        Using Stream As New FileStream(FarEnd.Name, FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 1)
+            Dim Reader = Threading.Tasks.Task.Run(
+                Sub()
+                    Do
+                        Frame.Add(Stream.ReadByte())
+                    Loop Until Frame.Count > 1 And Frame.Last() = &HC0
+                End Sub)
+            Assert.True(WaitFor(Function() Reader.IsCompleted))
+        End Using
         Return Frame.ToArray()
     End Function
 
@@ -317,7 +354,7 @@ Public Class AGWPESLTests
         Dim Header(35) As Byte
         Header(0) = RadioPort
         Header(4) = &H4B
-        Header(28) = Data.Length
+        BitConverter.GetBytes(Data.Length).CopyTo(Header, 28)
         Return Header.Concat(Data).ToArray()
     End Function
 End Class
