@@ -18,11 +18,11 @@ Public Class AGWPESL
     Dim LengthOfData As Integer
     Dim DataString As String
     Dim ASCII As System.Text.Encoding = System.Text.Encoding.ASCII
-    Dim TT1 As Integer
-    Dim TT2 As Integer
-    Dim TT21 As Integer
-    Dim TT22 As Integer
-    Dim TT23 As Integer
+    Dim TicksWithData As Integer
+    Dim FrameOpen As Integer
+    Dim FrameOpen21 As Integer
+    Dim FrameOpen22 As Integer
+    Dim FrameOpen23 As Integer
     ''' <summary>
     ''' The frame being read on each serial control: InputStr for Comm, InputStr1 to InputStr3 for
     ''' AxMSComm1 to AxMSComm3.
@@ -41,7 +41,7 @@ Public Class AGWPESL
     ''' <summary>
     ''' Number used for the label of the next port added to SetupPorts.
     ''' </summary>
-    Dim ITY
+    Dim NextPortNumber
     Dim I
     Dim frmSplash As Splash = New Splash
     Dim ControlCode As Integer
@@ -116,18 +116,18 @@ Public Class AGWPESL
     Function SaveSettings()
         On Error Resume Next
         Dim Idx
-        Dim EKORD
-        Dim TT
-        EKORD = ""
+        Dim PortList
+        Dim FieldsStart
+        PortList = ""
         For Idx = 0 To SetupPorts.Items.Count - 1
             ' Selecting each item in turn leaves the last item selected.
             SetupPorts.SelectedIndex = Idx
-            Dim CJJ
-            CJJ = SetupPorts.SelectedItem
-            TT = InStr(1, CJJ, ":::", CompareMethod.Text) + 3
+            Dim PortItem
+            PortItem = SetupPorts.SelectedItem
+            FieldsStart = InStr(1, PortItem, ":::", CompareMethod.Text) + 3
             ' Each entry adds ":::" and the item text after ":::", with its trailing backtick
             ' replaced. Example: "Port 0:::1`0`5`" adds ":::1`0`5`".
-            EKORD = EKORD & ":::" & Mid(CJJ, TT, Len(CJJ) - TT) & "`"
+            PortList = PortList & ":::" & Mid(PortItem, FieldsStart, Len(PortItem) - FieldsStart) & "`"
         Next
         Dim ifs As IsolatedStorageFile = IsolatedStorageFile.GetStore(IsolatedStorageScope.User Or _
         IsolatedStorageScope.Domain Or IsolatedStorageScope.Assembly, Nothing, Nothing)
@@ -139,12 +139,12 @@ Public Class AGWPESL
         Dim isfs As IsolatedStorageFileStream = New IsolatedStorageFileStream("AGWPELIsettings.ini", _
         FileMode.CreateNew, ifs)
 
-        Dim Idk As StreamWriter = New StreamWriter(isfs)
+        Dim Writer As StreamWriter = New StreamWriter(isfs)
 
         ' One comma-separated line. No field may contain a comma or ReadSettings will split it
         ' wrongly.
-        Idk.WriteLine(CommPortTU.Text & "," & PORTRATE.SelectedIndex & "," & AGWPETU.Text & "," & TCPIPPort.Text & "," & AutoS.Checked & "," & MachineName.Text & "," & EKORD)
-        Idk.Close()
+        Writer.WriteLine(CommPortTU.Text & "," & PORTRATE.SelectedIndex & "," & AGWPETU.Text & "," & TCPIPPort.Text & "," & AutoS.Checked & "," & MachineName.Text & "," & PortList)
+        Writer.Close()
     End Function
 
 
@@ -161,45 +161,45 @@ Public Class AGWPESL
         Dim J
         Dim F
         Dim CommPort
-        Dim MR
-        Dim PortAuto
+        Dim RadioPort
+        Dim RateIndex
 
 
-        Dim I2 As StreamReader = New StreamReader(isfs)
-        Dim I3 = I2.ReadLine
-        I2.Close()
+        Dim Reader As StreamReader = New StreamReader(isfs)
+        Dim SettingsLine = Reader.ReadLine
+        Reader.Close()
 
 
         ' The first three fields are stepped over; only the TCP port, autostart flag and host name
         ' are restored here.
         J = 1
-        F = InStr(I3, ",", CompareMethod.Text)
-        J = InStr(F + 1, I3, ",", CompareMethod.Text) - 1
-        F = InStr(J + 2, I3, ",", CompareMethod.Text) - 1
-        J = InStr(F + 2, I3, ",", CompareMethod.Text) - 1
-        TCPIPPort.Text = Mid(I3, F + 2, J - F - 1)
-        F = InStr(J + 2, I3, ",", CompareMethod.Text) - 1
-        AutoS.Checked = Mid(I3, J + 2, F - J - 1)
-        J = InStr(F + 2, I3, ",", CompareMethod.Text) - 1
-        MachineName.Text = Mid(I3, F + 2, J - F - 1)
+        F = InStr(SettingsLine, ",", CompareMethod.Text)
+        J = InStr(F + 1, SettingsLine, ",", CompareMethod.Text) - 1
+        F = InStr(J + 2, SettingsLine, ",", CompareMethod.Text) - 1
+        J = InStr(F + 2, SettingsLine, ",", CompareMethod.Text) - 1
+        TCPIPPort.Text = Mid(SettingsLine, F + 2, J - F - 1)
+        F = InStr(J + 2, SettingsLine, ",", CompareMethod.Text) - 1
+        AutoS.Checked = Mid(SettingsLine, J + 2, F - J - 1)
+        J = InStr(F + 2, SettingsLine, ",", CompareMethod.Text) - 1
+        MachineName.Text = Mid(SettingsLine, F + 2, J - F - 1)
         E = 1
-        ITY = 0
+        NextPortNumber = 0
         ' InStr returns 0 when no ":::" is left, so E becomes -1 and parsing stops. Items are
         ' appended to whatever the list already holds.
         Do While E <> -1
-            J = InStr(F + 2, I3, ":::", CompareMethod.Text) - 1
+            J = InStr(F + 2, SettingsLine, ":::", CompareMethod.Text) - 1
             E = J
             J = J + 2
             If E = -1 Then Return Nothing
-            F = InStr(J + 2, I3, "`", CompareMethod.Text) - 1
-            CommPort = Mid(I3, J + 2, F - J - 1)
-            J = InStr(F + 2, I3, "`", CompareMethod.Text) - 1
-            MR = Mid(I3, F + 2, J - F - 1)
-            F = InStr(J + 2, I3, "`", CompareMethod.Text) - 1
-            PortAuto = Mid(I3, J + 2, F - J - 1)
+            F = InStr(J + 2, SettingsLine, "`", CompareMethod.Text) - 1
+            CommPort = Mid(SettingsLine, J + 2, F - J - 1)
+            J = InStr(F + 2, SettingsLine, "`", CompareMethod.Text) - 1
+            RadioPort = Mid(SettingsLine, F + 2, J - F - 1)
+            F = InStr(J + 2, SettingsLine, "`", CompareMethod.Text) - 1
+            RateIndex = Mid(SettingsLine, J + 2, F - J - 1)
             ' Labels are renumbered from 0 whatever numbers were saved.
-            SetupPorts.Items.Add("Port " & ITY & ":::" & CommPort & "`" & MR & "`" & PortAuto & "`")
-            ITY = ITY + 1
+            SetupPorts.Items.Add("Port " & NextPortNumber & ":::" & CommPort & "`" & RadioPort & "`" & RateIndex & "`")
+            NextPortNumber = NextPortNumber + 1
         Loop
         Return Nothing
     End Function
@@ -207,13 +207,13 @@ Public Class AGWPESL
     Function ListenForData() As String
         On Error GoTo Err
         ControlCode = 0
-        Dim CommPort As Integer
+        Dim RadioPort As Integer
         Dim Got As Integer
         strRetPage = ""
         LengthOfData = 0
         ' A 1 microsecond poll keeps the timer tick from blocking when nothing is pending.
         If s.[Poll](1, SelectMode.SelectRead) Then
-            TT1 = TT1 + 1
+            TicksWithData = TicksWithData + 1
             ' Receive can return fewer than 36 bytes, so it is called until the whole header is in.
             Bytes = s.Receive(RecvBytes)
             ' Nothing received on a readable socket: AGWPE has closed the connection.
@@ -234,7 +234,7 @@ Public Class AGWPESL
             LengthOfData = BitConverter.ToInt32(RecvBytes, 28)
             strRetPage += ".:." & LengthOfData
             ControlCode = RecvBytes(4)
-            CommPort = RecvBytes(0)
+            RadioPort = RecvBytes(0)
             If LengthOfData <> 0 Then
                 ' b has LengthOfData + 1 slots; the extra last slot holds the closing C0 marker.
                 Dim b(LengthOfData) As Byte
@@ -269,25 +269,25 @@ Public Class AGWPESL
 
                     ToSendStr += Chr(&HC0)
 
-                    ' Every serial control whose DesiredPort entry equals CommPort gets the same
+                    ' Every serial control whose DesiredPort entry equals RadioPort gets the same
                     ' frame, and more than one can match.
-                    If CommPort = DesiredPort(0) Then
+                    If RadioPort = DesiredPort(0) Then
                         Comm.Output = ToSendStr
                     End If
-                    If CommPort = DesiredPort(1) Then
+                    If RadioPort = DesiredPort(1) Then
                         AxMSComm1.Output = ToSendStr
                     End If
-                    If CommPort = DesiredPort(2) Then
+                    If RadioPort = DesiredPort(2) Then
                         AxMSComm2.Output = ToSendStr
                     End If
-                    If CommPort = DesiredPort(3) Then
+                    If RadioPort = DesiredPort(3) Then
                         AxMSComm3.Output = ToSendStr
                     End If
                 Else
                     strRetPage += vbCrLf & ".:.:."
                     DataString = ASCII.GetString(b)
 
-                    strRetPage = strRetPage & ".::." & TT1 & vbCrLf
+                    strRetPage = strRetPage & ".::." & TicksWithData & vbCrLf
 
                     strRetPage += DataString
                     LengthOfData = 0
@@ -296,8 +296,9 @@ Public Class AGWPESL
 
             Return strRetPage
         Else
-            ' TT1 counts consecutive ticks that had data and restarts here when a tick finds none.
-            TT1 = 0
+            ' TicksWithData counts consecutive ticks that had data and restarts here when a tick finds
+            ' none.
+            TicksWithData = 0
         End If
 
         Exit Function
@@ -508,11 +509,11 @@ Err:
                 If Asc(TypedOut) = &HC0 Then
                     ' A C0 with no frame open, or straight after another C0, starts a new frame,
                     ' so back-to-back C0 bytes never produce an empty frame.
-                    If TT2 = 0 Or PreviousChar = &HC0 Then
-                        TT2 = 1
+                    If FrameOpen = 0 Or PreviousChar = &HC0 Then
+                        FrameOpen = 1
                         InputStr = TypedOut
                     Else
-                        If TT2 = 1 Then
+                        If FrameOpen = 1 Then
                             Timer2.Enabled = False
                             Dim B(Len(InputStr)) As Byte
                             PreviousChar = 0
@@ -545,7 +546,7 @@ Err:
                             SendRawData(B.Length - 3 - OffsetVal, DesiredPort(0))
                             s.Send(B, B.Length - 3 - OffsetVal, 0)
                             InputStr = ""
-                            TT2 = 0
+                            FrameOpen = 0
                             Timer2.Enabled = True
                         End If
                     End If
@@ -559,11 +560,11 @@ Err:
             If TypedOut <> "" Then
                 InputStr1 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
-                    If TT21 = 0 Or PreviousChar21 = &HC0 Then
-                        TT21 = 1
+                    If FrameOpen21 = 0 Or PreviousChar21 = &HC0 Then
+                        FrameOpen21 = 1
                         InputStr1 = TypedOut
                     Else
-                        If TT21 = 1 Then
+                        If FrameOpen21 = 1 Then
                             PreviousChar21 = 0
                             Dim B1(Len(InputStr1)) As Byte
                             Dim OffsetVal21 As Integer
@@ -587,7 +588,7 @@ Err:
                             SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(1))
                             s.Send(B1, B1.Length - 3 - OffsetVal21, 0)
                             InputStr1 = ""
-                            TT21 = 0
+                            FrameOpen21 = 0
                         End If
                     End If
                 End If
@@ -601,11 +602,11 @@ Err:
             If TypedOut <> "" Then
                 InputStr2 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
-                    If TT22 = 0 Or PreviousChar22 = &HC0 Then
-                        TT22 = 1
+                    If FrameOpen22 = 0 Or PreviousChar22 = &HC0 Then
+                        FrameOpen22 = 1
                         InputStr2 = TypedOut
                     Else
-                        If TT22 = 1 Then
+                        If FrameOpen22 = 1 Then
                             Dim B2(Len(InputStr2)) As Byte
                             PreviousChar22 = 0
                             Dim OffsetVal22 As Integer
@@ -627,7 +628,7 @@ Err:
                             SendRawData(B2.Length - 3 - OffsetVal22, DesiredPort(2))
                             s.Send(B2, B2.Length - 3 - OffsetVal22, 0)
                             InputStr2 = ""
-                            TT22 = 0
+                            FrameOpen22 = 0
                         End If
                     End If
                 End If
@@ -642,11 +643,11 @@ Err:
             If TypedOut <> "" Then
                 InputStr3 &= TypedOut
                 If Asc(TypedOut) = &HC0 Then
-                    If TT23 = 0 Or PreviousChar23 = &HC0 Then
-                        TT23 = 1
+                    If FrameOpen23 = 0 Or PreviousChar23 = &HC0 Then
+                        FrameOpen23 = 1
                         InputStr3 = TypedOut
                     Else
-                        If TT23 = 1 Then
+                        If FrameOpen23 = 1 Then
                             Dim B3(Len(InputStr3)) As Byte
                             PreviousChar23 = 0
                             Dim OffsetVal23 As Integer
@@ -668,7 +669,7 @@ Err:
                             SendRawData(B3.Length - 3 - OffsetVal23, DesiredPort(3))
                             s.Send(B3, B3.Length - 3 - OffsetVal23, 0)
                             InputStr3 = ""
-                            TT23 = 0
+                            FrameOpen23 = 0
                         End If
                     End If
                 End If
@@ -755,15 +756,15 @@ Err:
     End Function
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Dim PortCt
-        PortCt = -1
-        PortCt = SetupPorts.SelectedIndex
+        Dim PortIndex
+        PortIndex = -1
+        PortIndex = SetupPorts.SelectedIndex
 
 
-        If (Not CommPortTU.Text = "") And (Not AGWPETU.Text = "") And (PortCt > -1) Then
-            SetupPorts.Items.RemoveAt(PortCt)
+        If (Not CommPortTU.Text = "") And (Not AGWPETU.Text = "") And (PortIndex > -1) Then
+            SetupPorts.Items.RemoveAt(PortIndex)
             ' The item is replaced at the same index, and its label takes that index.
-            SetupPorts.Items.Insert(PortCt, "Port " & PortCt & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
+            SetupPorts.Items.Insert(PortIndex, "Port " & PortIndex & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
         Else
             MsgBox("Please fill in all required fields and select a port to update before updating")
         End If
@@ -772,15 +773,15 @@ Err:
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         If SetupPorts.Items.Count < 4 Then
             If (Not CommPortTU.Text = "") And Not (AGWPETU.Text = "") Then
-                SetupPorts.Items.Add("Port " & ITY & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
+                SetupPorts.Items.Add("Port " & NextPortNumber & ":::" & CommPortTU.Text & "`" & AGWPETU.Text & "`" & PORTRATE.SelectedIndex & "`")
             Else
                 MsgBox("Please fill in all required fields before adding a port to the interface")
             End If
         Else
             MsgBox("Sorry, a Maximum of Four Ports is imposed on this Version")
         End If
-        ' ITY advances even when the add is refused, so labels can skip numbers.
-        ITY = ITY + 1
+        ' NextPortNumber advances even when the add is refused, so labels can skip numbers.
+        NextPortNumber = NextPortNumber + 1
 
     End Sub
 
