@@ -212,7 +212,7 @@ Public Class AGWPESL
         strRetPage = ""
         LengthOfData = 0
         ' A 1 microsecond poll keeps the timer tick from blocking when nothing is pending.
-        If s.[Poll](1, SelectMode.SelectRead) Then
+        If s.Poll(1, SelectMode.SelectRead) Then
             TicksWithData = TicksWithData + 1
             ' Receive can return fewer than 36 bytes, so it is called until the whole header is in.
             Bytes = s.Receive(RecvBytes)
@@ -485,21 +485,17 @@ Err:
 
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        Dim ToBeRun
-        ToBeRun = ListenForData()
-        If ToBeRun <> "" Then
-        End If
+        ListenForData()
     End Sub
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
-        Dim TrueAns As Boolean = True
         Dim TypedOut As String
         Dim Idx
         Static PreviousChar21 As Byte
         Static PreviousChar22 As Byte
         Static PreviousChar23 As Byte
         On Error Resume Next
-        If Comm.PortOpen = TrueAns Then
+        If Comm.PortOpen Then
             TypedOut = ""
             TypedOut = Comm.Input
             If TypedOut <> "" Then
@@ -554,7 +550,7 @@ Err:
                 PreviousChar = Asc(TypedOut)
             End If
         End If
-        If AxMSComm1.PortOpen = TrueAns Then
+        If AxMSComm1.PortOpen Then
             TypedOut = ""
             TypedOut = AxMSComm1.Input
             If TypedOut <> "" Then
@@ -596,7 +592,7 @@ Err:
             End If
         End If
 
-        If AxMSComm2.PortOpen = TrueAns Then
+        If AxMSComm2.PortOpen Then
             TypedOut = ""
             TypedOut = AxMSComm2.Input
             If TypedOut <> "" Then
@@ -637,7 +633,7 @@ Err:
         End If
 
 
-        If AxMSComm3.PortOpen = TrueAns Then
+        If AxMSComm3.PortOpen Then
             TypedOut = ""
             TypedOut = AxMSComm3.Input
             If TypedOut <> "" Then
@@ -711,23 +707,22 @@ Err:
     End Sub
 
     Private Sub AGWPESL_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Dim TrueAns As Boolean = True
         On Error Resume Next
         ' On Error Resume Next lets the ports and socket still be closed if saving fails.
         SaveSettings()
-        If Comm.PortOpen = TrueAns Then
+        If Comm.PortOpen Then
             Comm.PortOpen = False
         End If
 
-        If AxMSComm1.PortOpen = TrueAns Then
+        If AxMSComm1.PortOpen Then
             AxMSComm1.PortOpen = False
         End If
 
-        If AxMSComm2.PortOpen = TrueAns Then
+        If AxMSComm2.PortOpen Then
             AxMSComm2.PortOpen = False
         End If
 
-        If AxMSComm3.PortOpen = TrueAns Then
+        If AxMSComm3.PortOpen Then
             AxMSComm3.PortOpen = False
         End If
         s.Close()
@@ -811,9 +806,6 @@ Err:
 
     Private Sub SysTray_MouseUpEvent(ByVal sender As Object, ByVal e As AxSysTrayCtl.__cSysTray_MouseUpEvent) Handles SysTray.MouseUpEvent
         MenuItem5_Click("MouseUp", EventArgs.Empty)
-    End Sub
-
-    Private Sub NeverCalled()
     End Sub
 
     Private Sub Timer3_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer3.Tick
