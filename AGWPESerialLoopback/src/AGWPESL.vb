@@ -219,7 +219,7 @@ Public Class AGWPESL
             ' Nothing received on a readable socket: AGWPE has closed the connection.
             If Bytes = 0 Then GoTo Err
             Do While Bytes < RecvBytes.Length
-                Got = s.Receive(RecvBytes, Bytes, RecvBytes.Length - Bytes, 0)
+                Got = s.Receive(RecvBytes, Bytes, RecvBytes.Length - Bytes, SocketFlags.None)
                 If Got = 0 Then GoTo Err
                 Bytes += Got
             Loop
@@ -239,9 +239,9 @@ Public Class AGWPESL
                 ' b has LengthOfData + 1 slots; the extra last slot holds the closing C0 marker.
                 Dim b(LengthOfData) As Byte
                 ' Receive may return fewer than LengthOfData bytes, so it is called until all are in.
-                Bytes = s.Receive(b, LengthOfData, 0)
+                Bytes = s.Receive(b, LengthOfData, SocketFlags.None)
                 Do While Bytes < LengthOfData
-                    Got = s.Receive(b, Bytes, LengthOfData - Bytes, 0)
+                    Got = s.Receive(b, Bytes, LengthOfData - Bytes, SocketFlags.None)
                     If Got = 0 Then GoTo Err
                     Bytes += Got
                 Loop
@@ -370,7 +370,7 @@ Err:
         ByteReg(33) = 0
         ByteReg(34) = 0
         ByteReg(35) = 0
-        s.Send(ByteReg, ByteReg.Length, 0)
+        s.Send(ByteReg, ByteReg.Length, SocketFlags.None)
         Return Nothing
     End Function
 
@@ -413,7 +413,7 @@ Err:
         ByteReg(33) = 0
         ByteReg(34) = 0
         ByteReg(35) = 0
-        s.Send(ByteReg, ByteReg.Length, 0)
+        s.Send(ByteReg, ByteReg.Length, SocketFlags.None)
         Return "Sent!  ASCII CODE: " & ByteReg(4) & " In Hex: " & Hex(ByteReg(4))
     End Function
 
@@ -455,7 +455,7 @@ Err:
         ByteReg(33) = 0
         ByteReg(34) = 0
         ByteReg(35) = 0
-        s.Send(ByteReg, ByteReg.Length, 0)
+        s.Send(ByteReg, ByteReg.Length, SocketFlags.None)
         Return Nothing
     End Function
 
@@ -540,7 +540,7 @@ Err:
                             ' slots, count 3, so the port byte, 41 and 42 are sent. Each folded
                             ' pair shortens the data by one more byte.
                             SendRawData(B.Length - 3 - OffsetVal, DesiredPort(0))
-                            s.Send(B, B.Length - 3 - OffsetVal, 0)
+                            s.Send(B, B.Length - 3 - OffsetVal, SocketFlags.None)
                             InputStr = ""
                             FrameOpen = 0
                             Timer2.Enabled = True
@@ -582,7 +582,7 @@ Err:
                             ' Each folded pair shortens the decoded data by one byte, so the
                             ' count also subtracts OffsetVal21.
                             SendRawData(B1.Length - 3 - OffsetVal21, DesiredPort(1))
-                            s.Send(B1, B1.Length - 3 - OffsetVal21, 0)
+                            s.Send(B1, B1.Length - 3 - OffsetVal21, SocketFlags.None)
                             InputStr1 = ""
                             FrameOpen21 = 0
                         End If
@@ -622,7 +622,7 @@ Err:
                             Next
                             B2(0) = DesiredPort(2)
                             SendRawData(B2.Length - 3 - OffsetVal22, DesiredPort(2))
-                            s.Send(B2, B2.Length - 3 - OffsetVal22, 0)
+                            s.Send(B2, B2.Length - 3 - OffsetVal22, SocketFlags.None)
                             InputStr2 = ""
                             FrameOpen22 = 0
                         End If
@@ -663,7 +663,7 @@ Err:
                             Next
                             B3(0) = DesiredPort(3)
                             SendRawData(B3.Length - 3 - OffsetVal23, DesiredPort(3))
-                            s.Send(B3, B3.Length - 3 - OffsetVal23, 0)
+                            s.Send(B3, B3.Length - 3 - OffsetVal23, SocketFlags.None)
                             InputStr3 = ""
                             FrameOpen23 = 0
                         End If
